@@ -1,57 +1,3 @@
-Imports Microsoft.Office.Core
-
-''' <summary>
-''' Pen class used for drawing
-''' </summary>
-<System.Runtime.InteropServices.Guid("5664F3C5-D644-4E87-B95C-1F632171EBF4"), System.Runtime.InteropServices.ProgId("miroVik.c_pen"), System.Runtime.InteropServices.ClassInterfaceAttribute(System.Runtime.InteropServices.ClassInterfaceType.AutoDual)> Public Class c_pen
-  Private p_color As Long
-  Private p_dashStyle As MsoLineDashStyle
-  Private p_weight As Double
-  Property weight As Double
-    Get
-      weight = p_weight
-    End Get
-    Set(value As Double)
-      p_weight = value
-    End Set
-  End Property
-  Property color As Long
-    Get
-      color = p_color
-    End Get
-    Set(value As Long)
-      p_color = value
-    End Set
-  End Property
-  Property dashStyle As MsoLineDashStyle
-    Get
-      dashStyle = p_dashStyle
-    End Get
-    Set(value As MsoLineDashStyle)
-      p_dashStyle = value
-    End Set
-  End Property
-  ''' <summary>
-  ''' Splits p_color as RGB packs it: red in the low byte, green in the second, blue in the third.
-  ''' For example, &amp;H336699 gives r=&amp;H99, g=&amp;H66 and b=&amp;H33. Always returns True.
-  ''' </summary>
-  Public Function getRGB(ByRef r As Integer, ByRef g As Integer, ByRef b As Integer)
-    r = p_color And &HFF
-    g = (p_color And &HFF00) \ 256
-    ' Dividing by 65536 drops the green bits the mask keeps, leaving only the third byte.
-    b = (p_color And &HFFFF00) \ 65536
-    getRGB = True
-  End Function
-  ''' <summary>
-  ''' A new pen draws solid black at weight 0.25.
-  ''' </summary>
-  Public Sub New()
-    color = RGB(0, 0, 0)
-    dashStyle = MsoLineDashStyle.msoLineSolid
-    weight = 0.25
-  End Sub
-End Class
-
 ''' <summary>
 ''' Node class
 ''' </summary>
@@ -69,4 +15,16 @@ End Class
     Me.Y = Y
     Me.isSupport = isSupport
   End Sub
+End Class
+
+''' <summary>
+''' Beam class: joins node ni to node nj. addBeam sets only i, ni and nj, so xsI and emod start at 1
+''' and the results come in units of EI = 1.
+''' </summary>
+<System.Runtime.InteropServices.Guid("2D82442A-51C3-412F-AF8D-72EFF7F729C7"), System.Runtime.InteropServices.ProgId("cylaTro.c_Beam"), System.Runtime.InteropServices.ClassInterfaceAttribute(System.Runtime.InteropServices.ClassInterfaceType.AutoDual)> Public Class c_Beam
+  Public i As Integer
+  Public ni As Integer
+  Public nj As Integer
+  Public xsI As Double = 1
+  Public emod As Double = 1
 End Class

@@ -414,14 +414,14 @@ Public Class c_Dutr
                 w = lc.res_beams.itemByKeyPair(key, 0#)
                 ' A free cantilever end has no support row and no entry, so its moment counts as
                 ' 0.
-                If TypeName(w) = "Empty" Then
-                    m1 = 0 '0 if Empty
+                If TypeName(w) = "Nothing" Then
+                    m1 = 0 '0 if Nothing
                 Else
                     m1 = w(2) 'Momentenanteil von mtx
                 End If
                 w = lc.res_beams.itemByKeyPair(key, 1#)
-                If TypeName(w) = "Empty" Then
-                    mitte = 0 '0 if Empty
+                If TypeName(w) = "Nothing" Then
+                    mitte = 0 '0 if Nothing
                 Else
                     mitte = w(2) 'Momentenanteil von mtx + 'äußere Momente...
                 End If
@@ -433,7 +433,7 @@ Public Class c_Dutr
                     For ite = 0 To 10
                         x = ite / 10
                         w = lc.res_beams.itemByKeyPair(key, x)
-                        If TypeName(w) = "Empty" Then
+                        If TypeName(w) = "Nothing" Then
                             initData(mtx1)
                             If beamIsLeftCantilever(key) Then
                                 mtx1(2) = mitte * x * lc_fac 'from middle point: mitte * x 'from start node: m1*(1-x)   -  the correct Solution stand in between (in the left Cantilever case this is simple x)
@@ -663,9 +663,9 @@ Public Class c_Dutr
             k1 = (beamLength(beams.keyAtIndex(i)) * ic / b.xsI)
             b = beams.itemByIndex(i + 1)
             k2 = (beamLength(beams.keyAtIndex(i + 1)) * ic / b.xsI)
-            mtx(field - 1, field) = k1
+            mtx(field, field - 1) = k1
             mtx(field, field) = 2 * (k1 + k2)
-            mtx(field + 1, field) = k2
+            mtx(field, field + 1) = k2
             field = field + 1
         Next
         mtx(field, field) = 1

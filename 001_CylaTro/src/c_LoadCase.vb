@@ -5,6 +5,7 @@
 <System.Runtime.InteropServices.ClassInterfaceAttribute(System.Runtime.InteropServices.ClassInterfaceType.AutoDual)> _
 Public Class c_LoadCase
   Public name As String
+  Public [short] As String
   Public GAMMA As Double
   Public kmod As Double
   Public loadItems As c_wmarray

@@ -353,11 +353,11 @@ Partial Public Class c_sup
                                             signaddif = If(n0(n2 + 2 * (index + 1), 2) <> "", "+", "")
                                             If addOwnName Then 'если указано поименное трансформирование
                                                 If keepConstitutionHistory Then
-                                                    n0(n2 + 2 * (index + 1), 2) = signaddif & psiStr _
+                                                    n0(n2 + 2 * (index + 1), 2) = n0(n2 + 2 * (index + 1), 2) & signaddif & psiStr _
                                                     & "<div id=""valdiv"">{" & Format(wmda(n2 + 2 * (index + 1), 0), "0.00") & "}</div>[" _
                                                     & wmda(n2 + 2 * (index + 1), 2) & "]"
                                                 Else
-                                                    n0(n2 + 2 * (index + 1), 2) = signaddif & psiStr _
+                                                    n0(n2 + 2 * (index + 1), 2) = n0(n2 + 2 * (index + 1), 2) & signaddif & psiStr _
                                                     & "<div id=""valdiv"">{" & Format(wmda(n2 + 2 * (index + 1), 0), "0.00") & "}</div>"
                                                 End If
                                             Else
@@ -396,11 +396,11 @@ Partial Public Class c_sup
                                                 signaddif = If(n0(n2 + 2 * (index + 1), 2) <> "", "+", "")
                                                 If addOwnName Then 'если указано поименное трансформирование
                                                     If keepConstitutionHistory Then
-                                                        n0(n2 + 2 * (index + 1), 2) = signaddif & psiStr _
+                                                        n0(n2 + 2 * (index + 1), 2) = n0(n2 + 2 * (index + 1), 2) & signaddif & psiStr _
                                                         & "<div id=""valdiv"">{" & Format(wmda(n2 + 2 * (index + 1), 0), "0.00") & "}</div>[" _
                                                         & wmda(n2 + 2 * (index + 1), 2) & "]"
                                                     Else
-                                                        n0(n2 + 2 * (index + 1), 2) = signaddif & psiStr _
+                                                        n0(n2 + 2 * (index + 1), 2) = n0(n2 + 2 * (index + 1), 2) & signaddif & psiStr _
                                                         & "<div id=""valdiv"">{" & Format(wmda(n2 + 2 * (index + 1), 0), "0.00") & "}</div>"
                                                     End If
                                                 Else

@@ -373,6 +373,7 @@ Public Class c_wmarray
             p_keys2(nKeys) = myKey2
         End If
 
+        If IsArray(myData) Then myData = myData.Clone() ' each entry keeps its own array
         p_data(nKeys) = myData
 
         ' Returns the key actually stored, including a generated one.
@@ -456,6 +457,7 @@ Public Class c_wmarray
         ' the allocated array.
         If myIndex >= LBound(p_data) And myIndex <= UBound(p_data) Then
             SetByIndex = p_data(myIndex)
+            If IsArray(myData) Then myData = myData.Clone()
             p_data(myIndex) = myData
         End If
 
@@ -470,6 +472,7 @@ Public Class c_wmarray
             ' Only the first item with this key is changed, even when duplicate keys are allowed.
             If p_keys(i) = myKey Then
                 SetByKey = p_data(i)
+                If IsArray(myData) Then myData = myData.Clone()
                 p_data(i) = myData
                 Exit For
             End If
@@ -497,6 +500,7 @@ Public Class c_wmarray
         For i = 0 To nKeys
             If p_keys(i) = myKey And p_keys2(i) = myKey2 Then
                 SetByKeyPair = p_data(i)
+                If IsArray(myData) Then myData = myData.Clone()
                 p_data(i) = myData
                 Exit For
             End If

@@ -490,6 +490,14 @@ Public Class c_MiroVik
         '--- erfassen und tracken
         p_shapeArray(UBound(p_shapeArray, 1)) = myShape.Name
     End Function
+    '--- Getrackte Shapes gruppieren
+    Public Function group() As Excel.Shape
+        ' The shapes that setName tracked become one group shape, which is then tracked in their
+        ' place.
+        group = RefSheet.Shapes.Range(p_shapeArray).Group()
+        p_shapeArray = Nothing
+        Call setName(group)
+    End Function
     '--- Zeichnungsstift aufs Shape anwenden
     Private Sub applyPen(myShape As Excel.Shape)
         With myShape
@@ -714,8 +722,8 @@ Public Class c_MiroVik
                               Optional arrow_Style As Integer = 3, _
                               Optional arrow_Width As Integer = 3, _
                               Optional arrow_Length As Integer = 3, _
-                              Optional line_Weight As Single = Nothing, _
-                              Optional lineColorOverwrite As Integer = Nothing, _
+                              Optional line_Weight As Object = Nothing, _
+                              Optional lineColorOverwrite As Object = Nothing, _
                               Optional transformCoordinates As Boolean = True) As Boolean
         '--- Voreinstellungen
         '--- Überschriebene Eigenschaften in der Parameterliste werden hier voreingestellt,
@@ -855,7 +863,7 @@ Public Class c_MiroVik
                              Optional filled As Boolean = False, _
                              Optional transformCoordinates As Boolean = True, _
                              Optional orientation As Microsoft.Office.Core.MsoTextOrientation = Microsoft.Office.Core.MsoTextOrientation.msoTextOrientationHorizontal, _
-                             Optional fontColorOverwrite As Integer = Nothing, _
+                             Optional fontColorOverwrite As Object = Nothing, _
                              Optional rotation As Single = 0) As Boolean
         Dim myShape As Excel.Shape
         Dim l01 As New c_point
@@ -1441,7 +1449,7 @@ Public Class c_MiroVik
         End Select
 
         myLoad = New List(Of c_point)  'Was immer kommt, die Zeichnung ist gleich -> nur Zuordnung ändert sich
-        If IsNothing(q_right) Then
+        If IsNothing(q_right_mm) Then
             q1 = q
         Else
             q1 = q_right
@@ -1537,8 +1545,8 @@ Public Class c_MiroVik
                                     loadType As e_miroVikLoadType, _
                                     arrowSize_mm As Single, _
                             Optional xyIsArrowpoint As Boolean = False, _
-                            Optional weightOverwrite As Single = Nothing, _
-                            Optional colorOverwrite As Integer = Nothing)
+                            Optional weightOverwrite As Object = Nothing, _
+                            Optional colorOverwrite As Object = Nothing)
 
         ' FDraw_mm is the arrow length on paper, converted with the y scale.
         Dim FDraw As Single = Me.mmToUser_Y(FDraw_mm)
@@ -1606,8 +1614,8 @@ Public Class c_MiroVik
                                     loadType As e_miroVikLoadType, _
                                     arrowSize_mm As Single, _
                             Optional xyIsArrowpoint As Boolean = False, _
-                            Optional weightOverwrite As Single = Nothing, _
-                            Optional colorOverwrite As Integer = Nothing)
+                            Optional weightOverwrite As Object = Nothing, _
+                            Optional colorOverwrite As Object = Nothing)
 
         Dim FDraw As Single = Me.mmToUser_Y(FDraw_mm)
 
