@@ -329,7 +329,7 @@ Namespace Microsoft.Office.Interop.Excel
         ''' </summary>
         Public Overrides Function ToString() As String
             Dim s As String = String.Format(CultureInfo.InvariantCulture, "{0} {1} at ({2:0.0}, {3:0.0}) size {4:0.0} x {5:0.0} line {6} dash {7} weight {8:0.00}",
-                                            Kind, Name, Left, Top, Width, Height, colour(Line.ForeColor.RGB), CInt(Line.DashStyle), Line.Weight)
+                                            Kind, Name, Left, Top, Width, Height, If(Line.Visible = MsoTriState.msoFalse, "none", colour(Line.ForeColor.RGB)), CInt(Line.DashStyle), Line.Weight)
             If Fill.Visible <> MsoTriState.msoFalse Then s &= " fill " & colour(Fill.ForeColor.RGB)
             If TextFrame.Characters().Text <> "" Then s &= " text """ & TextFrame.Characters().Text & """"
             For Each p In Points
