@@ -5,28 +5,28 @@ Imports Shape = Microsoft.Office.Interop.Excel.Shape
 Imports Worksheet = Microsoft.Office.Interop.Excel.Worksheet
 
 Public Class DrawTests
-    Private pressed As Boolean
-
     ''' <summary>
-    ''' Waits in the background for the message box that draw shows and presses its OK button, as
-    ''' a user would.
+    ''' Runs draw while a background thread waits for the message box that it shows and presses
+    ''' its OK button, as a user would; the box must have been there.
     ''' </summary>
-    Private Function pressOk() As Thread
-        pressed = False
-        Dim t As New Thread(Sub()
-                                For i = 1 To 300
-                                    Thread.Sleep(100)
-                                    Dim box As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault()
-                                    If box IsNot Nothing Then
-                                        box.Invoke(Sub() box.Controls.OfType(Of Button)().Single().PerformClick())
-                                        pressed = True
-                                        Return
-                                    End If
-                                Next
-                            End Sub)
-        t.IsBackground = True
-        t.Start()
-        Return t
+    Private Function pressingOk(ByVal draw As Func(Of Object)) As Object
+        Dim pressed As Boolean
+        Dim closer As New Thread(Sub()
+                                     For i = 1 To 300
+                                         Thread.Sleep(100)
+                                         Dim box As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.Visible)
+                                         Try
+                                             box?.Invoke(Sub() box.Controls.OfType(Of Button)().Single().PerformClick())
+                                             pressed = box IsNot Nothing
+                                         Catch ex As ObjectDisposedException
+                                         End Try
+                                         If pressed Then Return
+                                     Next
+                                 End Sub)
+        closer.IsBackground = True
+        closer.Start()
+        pressingOk = draw()
+        Assert.True(closer.Join(5000) And pressed)
     End Function
 
     Private Function texts(ByVal shapes As IEnumerable(Of Shape)) As String()
@@ -46,9 +46,7 @@ Public Class DrawTests
         dutr.addLC(33, "s").addF(2, 2.0, 0)
         dutr.addLC(41, "w").addq(3, 2)
         Dim sheet As New Worksheet
-        Dim closer As Thread = pressOk()
-        Dim group As Shape = dutr.draw(sheet.Range("B2:K12"))
-        Assert.True(closer.Join(1000) And pressed)
+        Dim group As Shape = pressingOk(Function() dutr.draw(sheet.Range("B2:K12")))
 
         Assert.Same(group, sheet.Shapes.Cast(Of Shape)().Single())
         Dim items As List(Of Shape) = group.GroupItems
@@ -80,12 +78,9 @@ Public Class DrawTests
         dutr.addLC(10, "g").addq(1, 10)
         Dim sheet As New Worksheet
         Dim other As Shape = sheet.Shapes.AddLine(0, 0, 1, 1)
-        pressOk()
-        dutr.draw(sheet.Range("B2:K12"), False, "")
+        pressingOk(Function() dutr.draw(sheet.Range("B2:K12"), False, ""))
         Assert.Equal(2, sheet.Shapes.Count)
-        Dim closer As Thread = pressOk()
-        Assert.Null(dutr.draw(sheet.Range("B2:K12"), True))
-        Assert.True(closer.Join(1000) And pressed)
+        Assert.Null(pressingOk(Function() dutr.draw(sheet.Range("B2:K12"), True)))
         Assert.Same(other, sheet.Shapes.Cast(Of Shape)().Single())
     End Sub
 End Class
