@@ -141,4 +141,18 @@ Public Class BeamTests
         ' The tip moves with the end rotation of the span beside it: 26.67 of its own plus 2 * 35.
         Assert.Equal(96.666667, Beam.Res(s, 3, 1.0, 4), 5)
     End Sub
+
+    <Fact>
+    Public Sub NodeAndPenHelpers()
+        Dim node As Object = CreateObject("cylaTro.c_Node")
+        node.i = 7
+        node.xy(2.5, 1, False)
+        node.xy(3.5, 2)
+        Assert.Equal(New Object() {7, 3.5, 2.0, True}, New Object() {node.i, node.x, node.Y, node.isSupport})
+        Dim pen As Object = CreateObject("miroVik.c_pen")
+        pen.color = &H336699
+        Dim r, g, b As Integer
+        Assert.True(pen.getRGB(r, g, b))
+        Assert.Equal(New Integer() {&H99, &H66, &H33}, New Integer() {r, g, b})
+    End Sub
 End Class

@@ -145,6 +145,11 @@ Public Class MiroVikTests
         Assert.Equal("given", drawn().Last().TextFrame.Characters().Text)
         m.drawDimensionLine(0, 0, 30, 40)
         Assert.Equal("50.00", drawn().Last().TextFrame.Characters().Text)
+        m.drawDimensionLine(0, 0, 30, 40, , 5, 1)
+        Assert.Equal("40.00", drawn().Last().TextFrame.Characters().Text)
+        Dim vertical As Shape = drawn()(sheet.Shapes.Count - 4)
+        Assert.Equal(48 - 5 * ptPerMm, vertical.Points(1)(0), 3)
+        Assert.Equal(vertical.Points(0)(0), vertical.Points(1)(0))
 
         before = sheet.Shapes.Count
         m.drawCoordCross(10, 10, 30, 30)

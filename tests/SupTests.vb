@@ -27,12 +27,17 @@ Public Class SupTests
     ''' g always, n where it governs with psi 0.7 and combStr N, s instead where it governs more.
     ''' </summary>
     Private Function combined(ByVal dutr As Object) As Object
-        Dim sup As Object = CreateObject("cylaTro.c_sup")
+        Dim sup As Object = selfWeight(dutr)
         sup.name = "A"
         sup.short = "A"
-        dutr.lcSup(10, sup, wmd_add)
         sup.lcSup(dutr.loadCases.itemByKey(21), 21, wmd_addif, 0.7, 1.0, True, "N", Nothing, True)
         sup.lcSup(dutr.loadCases.itemByKey(32), 32, wmd_or, 1.0, 1.0, True, "S")
+        Return sup
+    End Function
+
+    Private Function selfWeight(ByVal dutr As Object) As Object
+        Dim sup As Object = CreateObject("cylaTro.c_sup")
+        dutr.lcSup(10, sup, wmd_add)
         Return sup
     End Function
 
@@ -43,8 +48,7 @@ Public Class SupTests
     <Fact>
     Public Sub SuperposesALoadCase()
         Dim dutr As Object = solved()
-        Dim sup As Object = CreateObject("cylaTro.c_sup")
-        dutr.lcSup(10, sup, wmd_add)
+        Dim sup As Object = selfWeight(dutr)
         Dim row = sup.sup_beam.itemByKeyPair(2, 1.0)
         Assert.Equal(-23.203125, row(2, 0), 9)
         Assert.Equal(-23.203125, row(3, 0), 9)
@@ -140,9 +144,8 @@ Public Class SupTests
     Public Sub MergesSuperpositions()
         Dim dutr As Object = solved()
         Dim a As Object = combined(dutr)
-        Dim b As Object = CreateObject("cylaTro.c_sup")
+        Dim b As Object = selfWeight(dutr)
         b.name = "B"
-        dutr.lcSup(10, b, wmd_add)
         b.SupSup(a, wmd_add, 0.9, 1.1)
         Dim row = b.sup_beam.itemByKeyPair(2, 0.5)
         Assert.Equal(7.8046875 + 0.99 * 4.359375, row(3, 0), 9)
@@ -159,17 +162,15 @@ Public Class SupTests
     Public Sub MergesUnderAddIfAndOrAndSkipsAZeroFactor()
         Dim dutr As Object = solved()
         Dim a As Object = combined(dutr)
-        Dim b As Object = CreateObject("cylaTro.c_sup")
-        dutr.lcSup(10, b, wmd_add)
+        Dim b As Object = selfWeight(dutr)
         b.SupSup(a, wmd_addif, 1, 1, True, Nothing, False, True)
         Dim row = b.sup_beam.itemByKeyPair(2, 0.5)
-        ' The minimum moment grows toward negative by a's 4.36 per kmod: not taken. The maximum is.
+        ' a's maximum moment raises the maximum row; its minimum, 4.36, would raise the minimum row.
         Assert.Equal(7.8046875 * 2, row(2, 0), 9)
         Assert.Equal(7.8046875, row(3, 0), 9)
         Assert.Equal("gam·g<sub>k</sub>" & valdiv("5.78") & "+ a" & valdiv("7.80"), row(2, 2))
 
-        Dim c As Object = CreateObject("cylaTro.c_sup")
-        dutr.lcSup(10, c, wmd_add)
+        Dim c As Object = selfWeight(dutr)
         c.SupSup(a, wmd_or, 1, 1, True, Nothing, True, False)
         row = c.sup_beam.itemByKeyPair(2, 0.5)
         Assert.Equal(14.0, row(4, 0), 9)
