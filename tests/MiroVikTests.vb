@@ -278,6 +278,9 @@ Public Class MiroVikTests
         m.drawXS(12, 24, matName, alpha, alpha <> 0)
         Assert.Equal(1, sheet.Shapes.Count)
         Assert.Equal(expected, kinds(drawn()(0).GroupItems))
+        ' The same drawer goes on with a new default pen.
+        m.drawLine(0, 0, 10, 20)
+        Assert.Equal(0.25F, drawn()(1).Line.Weight)
     End Sub
 
     <Fact>

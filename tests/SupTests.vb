@@ -159,6 +159,22 @@ Public Class SupTests
     End Sub
 
     <Fact>
+    Public Sub MergesIntoAnEmptySuperpositionWithoutZeroRows()
+        Dim dutr As Object = Beam.Solved(0, New Double() {6, 6, 6}, 0, Sub(d) d.addLC(31, "s", 1.5, 0.9).addq(2, 5))
+        Dim c As Object = CreateObject("cylaTro.c_sup")
+        dutr.lcSup(31, c, wmd_add)
+        c.short = "S"
+        Dim h As Object = CreateObject("cylaTro.c_sup")
+        h.SupSup(c, wmd_add, 1, 1, False)
+        Assert.Equal(20.25, h.sup_beam.itemByKeyPair(2, 0.5)(2, 0), 9)
+        Dim node = h.sup_nodes.itemByKey(2)
+        Assert.Equal(24.75, node(0, 0), 9)
+        Assert.Equal(" s" & valdiv("24.75") & "[gam·s<sub>k</sub>" & valdiv("16.50") & "]", node(0, 2))
+        ' Each row of the new node entry shows its own value.
+        Assert.Equal(" s" & valdiv("0.00") & "[]", node(9, 2))
+    End Sub
+
+    <Fact>
     Public Sub MergesUnderAddIfAndOrAndSkipsAZeroFactor()
         Dim dutr As Object = solved()
         Dim a As Object = combined(dutr)

@@ -300,19 +300,12 @@ Partial Public Class c_sup
                             For index = -1 To 3
                                 If addOwnName Then 'если указано поименное трансформирование
                                     If keepConstitutionHistory Then
-                                        itemByKeyPair(index + n2, 2) = signaddif & psiStr _
-                                        & "<div id=""valdiv"">{" & Format(wmda(index + n2, 0), "0.00") & "}</div>[" _
-                                        & wmda(index + n2, 2) & "]"
-                                        wmda(0 + 2 * (index + 1), 2) = psiStr & "<div id=""valdiv"">{" & Format(wmda(0, 0), "0.00") & "}</div>[" & wmda(index, 2) & "]"
-                                        wmda(1 + 2 * (index + 1), 2) = psiStr & "<div id=""valdiv"">{" & Format(wmda(1, 0), "0.00") & "}</div>[" & wmda(index, 2) & "]"
+                                        wmda(0 + 2 * (index + 1), 2) = psiStr & "<div id=""valdiv"">{" & Format(wmda(0 + 2 * (index + 1), 0), "0.00") & "}</div>[" & wmda(0 + 2 * (index + 1), 2) & "]"
+                                        wmda(1 + 2 * (index + 1), 2) = psiStr & "<div id=""valdiv"">{" & Format(wmda(1 + 2 * (index + 1), 0), "0.00") & "}</div>[" & wmda(1 + 2 * (index + 1), 2) & "]"
                                     Else
-                                        itemByKeyPair(index + n2, 2) = psiStr _
-                                        & "<div id=""valdiv"">{" & Format(wmda(index + n2, 0), "0.00") & "}</div>"
-                                        wmda(0 + 2 * (index + 1), 2) = psiStr & "<div id=""valdiv"">{" & Format(wmda(0, 0), "0.00") & "}</div>"
-                                        wmda(1 + 2 * (index + 1), 2) = psiStr & "<div id=""valdiv"">{" & Format(wmda(1, 0), "0.00") & "}</div>"
+                                        wmda(0 + 2 * (index + 1), 2) = psiStr & "<div id=""valdiv"">{" & Format(wmda(0 + 2 * (index + 1), 0), "0.00") & "}</div>"
+                                        wmda(1 + 2 * (index + 1), 2) = psiStr & "<div id=""valdiv"">{" & Format(wmda(1 + 2 * (index + 1), 0), "0.00") & "}</div>"
                                     End If
-                                Else
-                                    itemByKeyPair(index + n2, 2) = wmda(index, 2)
                                 End If
                             Next
                             sup_nodes.Add(wmda, key)

@@ -1304,7 +1304,7 @@ Public Class c_MiroVik
             Me.drawLine(-h * Math.Sin(alpha * PI / 180), h * Math.Cos(alpha * PI / 180), _
                       0, 0)
         End If
-        Me.pen = Nothing
+        Me.pen = New c_pen
         Me.group()
 
         drawXS = True
