@@ -172,6 +172,9 @@ Public Class SupTests
         Assert.Equal(" s" & valdiv("24.75") & "[gam·s<sub>k</sub>" & valdiv("16.50") & "]", node(0, 2))
         ' Each row of the new node entry shows its own value.
         Assert.Equal(" s" & valdiv("0.00") & "[]", node(9, 2))
+        ' The source keeps its own texts.
+        Assert.Equal({"gam·s<sub>k</sub>" & valdiv("13.50"), "gam·s<sub>k</sub>" & valdiv("16.50")},
+                     {c.sup_beam.itemByKeyPair(2, 0.5)(2, 2), c.sup_nodes.itemByKey(2)(0, 2)})
     End Sub
 
     <Fact>

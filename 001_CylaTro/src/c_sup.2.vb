@@ -57,7 +57,7 @@ Partial Public Class c_sup
                 For Each key In .sup_beam.keys(True, True)
                     For Each keyPair In .sup_beam.keys2ForKey(key) 'добавляем трансформируемые полки
                         If Not sup_beam.keyPairExists(key, keyPair) Then
-                            wmda = .sup_beam.itemByKeyPair(key, keyPair)
+                            wmda = .sup_beam.itemByKeyPair(key, keyPair).Clone() ' a copy: the source keeps its texts
                             psiStr = ""
                             If PSI <> 1 Then
                                 If psiCaption = Nothing Then
@@ -283,7 +283,7 @@ Partial Public Class c_sup
                     ' 3 gives rows 8 and 9.
                     For Each key In .sup_nodes.keys(True, True)
                         If Not sup_nodes.keyExists(key) Then
-                            wmda = .sup_nodes.itemByKey(key)
+                            wmda = .sup_nodes.itemByKey(key).Clone() ' a copy: the source keeps its texts
                             psiStr = ""
                             psiStr = ""
                             If PSI <> 1 Then
