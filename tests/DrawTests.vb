@@ -76,9 +76,12 @@ Public Class DrawTests
         Dim dutr As Object = CreateObject("cylaTro.c_Dutr")
         dutr.defineBeam(0, New Double() {4, 4}, 0)
         dutr.addLC(10, "g").addq(1, 10)
+        ' A key past the letter list is drawn under an empty header.
+        dutr.addLC(51, "x").addq(2, 5)
         Dim sheet As New Worksheet
         Dim other As Shape = sheet.Shapes.AddLine(0, 0, 1, 1)
-        pressingOk(Function() dutr.draw(sheet.Range("B2:K12"), False, ""))
+        Dim group As Shape = pressingOk(Function() dutr.draw(sheet.Range("B2:K12"), False, ""))
+        Assert.Equal(New String() {"4.00", "4.00", "G", "10.00", "", "5.00"}, texts(group.GroupItems))
         Assert.Equal(2, sheet.Shapes.Count)
         Assert.Null(pressingOk(Function() dutr.draw(sheet.Range("B2:K12"), True)))
         Assert.Same(other, sheet.Shapes.Cast(Of Shape)().Single())

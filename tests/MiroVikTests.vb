@@ -120,6 +120,7 @@ Public Class MiroVikTests
         Assert.Equal(Microsoft.Office.Core.MsoArrowheadStyle.msoArrowheadNone, arrow.Line.BeginArrowheadStyle)
         Assert.Equal(3, CInt(arrow.Line.EndArrowheadStyle))
         Assert.Equal(1.0F, arrow.Line.Weight)
+        Assert.Equal(RGB(200, 0, 0), arrow.Line.ForeColor.RGB)
         m.drawArrow(0, 0, 50, 0, 0, , , , 0.5, RGB(0, 200, 0))
         Assert.Equal(0.5F, drawn().Last().Line.Weight)
         Assert.Equal(RGB(0, 200, 0), drawn().Last().Line.ForeColor.RGB)
@@ -154,7 +155,7 @@ Public Class MiroVikTests
         before = sheet.Shapes.Count
         m.drawCoordCross(10, 10, 30, 30)
         Assert.Equal("label,label,label,line,line,msoShapeOval", kinds(drawn().Skip(before)))
-        Assert.Equal("(10/10.00)", drawn()(before).TextFrame.Characters().Text)
+        Assert.Equal("(10/10)", drawn()(before).TextFrame.Characters().Text)
 
         before = sheet.Shapes.Count
         m.drawScale(1, 100)
@@ -281,6 +282,18 @@ Public Class MiroVikTests
         ' The same drawer goes on with a new default pen.
         m.drawLine(0, 0, 10, 20)
         Assert.Equal(0.25F, drawn()(1).Line.Weight)
+    End Sub
+
+    <Fact>
+    Public Sub CrossSectionDimensionsSitFiveMmOff()
+        Dim m As Object = drawer("B2:D8")
+        m.drawXS(12, 24, "C24", 0, True)
+        Dim items As List(Of Shape) = drawn()(0).GroupItems
+        Dim outline As Shape = items.Last()
+        Dim level = items.Where(Function(s) s.Kind = "line" AndAlso s.Points(0)(1) = s.Points(1)(1)).Select(Function(s) Math.Round(s.Points(0)(1), 2))
+        Assert.Contains(Math.Round(outline.Top + outline.Height + 5 * ptPerMm, 2), level)
+        Dim upright = items.Where(Function(s) s.Kind = "line" AndAlso s.Points(0)(0) = s.Points(1)(0)).Select(Function(s) Math.Round(s.Points(0)(0), 2))
+        Assert.Contains(Math.Round(outline.Left - 5 * ptPerMm, 2), upright)
     End Sub
 
     <Fact>

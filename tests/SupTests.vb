@@ -124,6 +124,11 @@ Public Class SupTests
         sup.lcSup(dutr.loadCases.itemByKey(110), 110, wmd_addif, 0.6, 1, True, "", "ψ0")
         sup.lcSup(dutr.loadCases.itemByKey(250), 250, wmd_or)
         Assert.Equal("gam·n<sub>3,k</sub> +if+ψ0" & valdiv("0.60") & "·G<sub>k</sub> <or>250", sup.composition)
+        ' Units digits 0 and 8 name the cantilevers.
+        Dim spanwise As Object = CreateObject("cylaTro.c_sup")
+        spanwise.lcSup(dutr.loadCases.itemByKey(23), 30, wmd_add, 1, 1, True, "", Nothing, True)
+        spanwise.lcSup(dutr.loadCases.itemByKey(23), 38, wmd_add, 1, 1, True, "", Nothing, True)
+        Assert.Equal("s<sub>KL,k</sub> +s<sub>KR,k</sub>", spanwise.composition)
         ' combStr G sends the case to node rows 2 and 3 as well; other rows keep their zeros.
         Dim g As Object = CreateObject("cylaTro.c_sup")
         g.lcSup(dutr.loadCases.itemByKey(110), 110, wmd_add, 1, 1, True, "g")
@@ -158,12 +163,21 @@ Public Class SupTests
         Assert.Equal("gam·g<sub>k</sub> +0.90· 1.10·  A", b.composition)
     End Sub
 
-    <Fact>
-    Public Sub MergesIntoAnEmptySuperpositionWithoutZeroRows()
+    ''' <summary>
+    ''' Snow (31) on the middle one of three spans of 6, superposed as S.
+    ''' </summary>
+    Private Function snow() As Object
         Dim dutr As Object = Beam.Solved(0, New Double() {6, 6, 6}, 0, Sub(d) d.addLC(31, "s", 1.5, 0.9).addq(2, 5))
         Dim c As Object = CreateObject("cylaTro.c_sup")
         dutr.lcSup(31, c, wmd_add)
+        c.name = "S"
         c.short = "S"
+        Return c
+    End Function
+
+    <Fact>
+    Public Sub MergesIntoAnEmptySuperpositionWithoutZeroRows()
+        Dim c As Object = snow()
         Dim h As Object = CreateObject("cylaTro.c_sup")
         h.SupSup(c, wmd_add, 1, 1, False)
         Assert.Equal(20.25, h.sup_beam.itemByKeyPair(2, 0.5)(2, 0), 9)
@@ -175,6 +189,33 @@ Public Class SupTests
         ' The source keeps its own texts.
         Assert.Equal({"gam·s<sub>k</sub>" & valdiv("13.50"), "gam·s<sub>k</sub>" & valdiv("16.50")},
                      {c.sup_beam.itemByKeyPair(2, 0.5)(2, 2), c.sup_nodes.itemByKey(2)(0, 2)})
+        ' PSI scales the new entries' values, and every row is labelled.
+        Dim p As Object = CreateObject("cylaTro.c_sup")
+        p.SupSup(c, wmd_add, 0.7, 1, False)
+        Dim beamRow = p.sup_beam.itemByKeyPair(2, 0.5)
+        Assert.Equal(20.25 * 0.7, beamRow(3, 0), 9)
+        Assert.Equal("psi" & valdiv("0.70") & " s" & valdiv("20.25") & "[gam·s<sub>k</sub>" & valdiv("13.50") & "]", beamRow(3, 2))
+        Assert.Equal(24.75 * 0.7, p.sup_nodes.itemByKey(2)(1, 0), 9)
+    End Sub
+
+    <Fact>
+    Public Sub MergingKeepsTheCompositionAndTakesASourceOfNodesAlone()
+        Dim c As Object = snow()
+        ' A receiver from a one-span beam lacks spans 2 and 3.
+        Dim one As Object = Beam.Solved(0, New Double() {6}, 0, Sub(d) d.addLC(10, "g", 1).addq(1, 1))
+        Dim r As Object = CreateObject("cylaTro.c_sup")
+        one.lcSup(10, r, wmd_add)
+        r.SupSup(c, wmd_add)
+        Assert.Equal("g<sub>k</sub> + S", r.composition)
+        Assert.Equal(20.25, r.sup_beam.itemByKeyPair(2, 0.5)(2, 0), 9)
+
+        Dim n As Object = CreateObject("cylaTro.c_sup")
+        n.name = "R"
+        n.sup_nodes.Add(c.sup_nodes.itemByKey(2), 2)
+        Dim h As Object = CreateObject("cylaTro.c_sup")
+        h.SupSup(n, wmd_add)
+        Assert.Equal(24.75, h.sup_nodes.itemByKey(2)(0, 0), 9)
+        Assert.Equal(" R", h.composition)
     End Sub
 
     <Fact>
@@ -217,7 +258,37 @@ Public Class SupTests
         Assert.Equal(a.sup_beam.itemByKeyPair(2, 0.1)(2, 0), table(12, 6))
         Dim sls = a.getResultArray(-1, -1, wm_SLS, ls, idxL, lNameIdx, spannames)
         Assert.Equal(a.sup_beam.itemByKeyPair(2, 0.5)(5, 0), sls(16, 1))
+        ' Without loads the load and H columns stay 0; SLS needs none of the lookups.
+        Dim bare = a.getResultArray(-1, -1, wm_ULS, Nothing, idxL, lNameIdx, spannames)
+        Assert.Equal(New Object() {"1", 0.0, 0.1, 0.0}, New Object() {bare(12, 0), bare(12, 1), bare(12, 2), bare(12, 3)})
+        Assert.Equal(sls(16, 1), a.getResultArray(-1, -1, wm_SLS)(16, 1))
         Assert.Equal("A.html", a.htmlFilename)
+        Assert.Equal(IO.Path.GetDirectoryName(GetType(CylaTro.c_sup).Assembly.Location) & "\A.html", a.htmlFilename(True))
+    End Sub
+
+    <Fact>
+    Public Sub ResultTablesCompareEachSpanByItsLength()
+        ' Spans 4 and 8: the short span governs when its value per length is larger.
+        Dim dutr As Object = Beam.Solved(0, New Double() {4, 8}, 0, Sub(d)
+                                                                        Dim g = d.addLC(10, "g", 1, 0.6)
+                                                                        g.addq(1, 10)
+                                                                        g.addq(2, 3)
+                                                                        Dim q = d.addLC(20, "q", 1, 0.6)
+                                                                        q.addq(1, 10)
+                                                                        q.addq(2, 1.5)
+                                                                    End Sub)
+        Dim lengths() As Double = {4, 8}, idx() As Integer = {0, 0, 1}, names() As String = {"1", "2"}
+        Dim strength As Object = CreateObject("cylaTro.c_sup")
+        dutr.lcSup(10, strength, wmd_add)
+        Dim uls = strength.getMaxResultArray(-1, -1, wm_ULS, lengths, idx, New Integer() {0, 1}, names)
+        Assert.Equal(New Object() {14.333333333, "1", 0.0, 0.6, 4.0}, row(uls, 0))
+        Assert.Equal(New Object() {10.133333333, "1", 0.4, 0.6, 4.0}, row(uls, 2))
+        Dim fire = strength.getMaxResultArray(-1, -1, wm_FIRE, lengths, idx, New Integer() {0, 1}, names)
+        Assert.Equal("1", fire(2, 1))
+        Dim service As Object = CreateObject("cylaTro.c_sup")
+        dutr.lcSup(20, service, wmd_add)
+        Dim sls = service.getMaxResultArray(-1, -1, wm_SLS, lengths, idx, New Integer() {0, 1}, names)
+        Assert.Equal(New Object() {18.666666667, "1", 0.5, 4.0}, row(sls, 0, 3))
     End Sub
 
     <Fact>

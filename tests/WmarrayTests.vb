@@ -51,6 +51,11 @@ Public Class WmarrayTests
         Assert.Equal(3, a.count)
         Assert.Equal(New Object() {0.5, 0.7, 0.5}, a.keys2ForKey(1))
         Assert.Null(a.keys2ForKey(9))
+        ' An item without key2 does not hide a text key2 that exists.
+        Dim t As Object = CreateObject("cylaTro.c_wmarray")
+        t.Add("x", 1)
+        t.Add("y", 2, "t")
+        Assert.Contains("Key Exists", Assert.ThrowsAny(Of Exception)(Sub() t.Add("z", 3, "t")).Message)
     End Sub
 
     <Fact>
@@ -68,6 +73,7 @@ Public Class WmarrayTests
         Assert.Equal(New Object() {1, 2, 3}, a.keys(True, True))
         Assert.Equal(New Object() {0.5, 1.0, 0.0, 0.0}, a.keys2)
         Assert.Equal(3, a.keyAtIndex(0))
+        Assert.Empty(CreateObject("cylaTro.c_wmarray").keys(True, True))
     End Sub
 
     <Fact>

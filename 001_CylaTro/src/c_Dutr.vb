@@ -824,7 +824,7 @@ Public Class c_Dutr
                     wmd.Font.Bold = True
                     wmd.Font.Color = RGB(0, 0, 0)
                     wmd.Font.Size = 10
-                    lc_letter = IIf(lc_letterIndexLB + 1 < LBound(lc_letters) Or lc_letterIndexLB + 1 > UBound(lc_letters), "", lc_letters(lc_letterIndexLB + 1))
+                    lc_letter = If(lc_letterIndexLB + 1 < LBound(lc_letters) Or lc_letterIndexLB + 1 > UBound(lc_letters), "", lc_letters(lc_letterIndexLB + 1))
                     ' Each row sits 2 * 1.25 * 4 mm = 10 mm lower than the previous one.
                     wmd.drawText(LX + wmd.mmToUser_X(3), RHeight - mmTemp - lc_letterIndexLB * 2 * mmTemp * 1.25, lc_letter, miroVikAlign_bottom)
                     wmd.Font.Bold = False

@@ -20,32 +20,27 @@ Partial Public Class c_sup
         Dim wmda, keyPair, itemByKeyPair, n0 As Object
         Dim psiStr As String, cond As Boolean, signaddif As String
         With sourceSup
-            ' Everything below runs only when the source has beam entries, including node merging
-            ' and the composition text. A source with node entries but an empty beam table changes
-            ' nothing.
-            If .sup_beam.count <> 0 Then
+            ' Everything below runs when the source has beam or node entries. A source with neither
+            ' changes nothing.
+            If .sup_beam.count <> 0 Or .sup_nodes.count <> 0 Then
                 For Each key In .sup_beam.keys(True, True) ' здесь проверяем, если на балке элементы, то проверяем не существует ли пустых узлов.
                     ' если попадается нужный(ни с кем не спаренный) ключ - создаем новую пару с ним, а парный ключ берем = 0
                     For Each keyPair In .sup_beam.keys2ForKey(key)
                         ' With initWithZeros False, a pair missing from the receiver is left to
-                        ' the merge loop below. That loop adds the source array instead of
-                        ' combining by the rule.
+                        ' the merge loop below. That loop adds the source array, scaled by
+                        ' PSI·GAMMA, instead of combining by the rule.
                         If Not sup_beam.keyPairExists(key, keyPair) And initWithZeros Then
                             'в суппорт-приемник добавляем пару-нолик под пустой базовый узел. тип вмд = 0
                             For n1 = 0 To 5
                                 ' A placeholder row has value 0, column 1 at 0.6 (the same value
                                 ' the add rule gives rows 4 and 5) and empty formula text.
+                                ' composition keeps its text.
                                 bm(n1, 0) = 0.0
                                 bm(n1, 1) = 0.6
                                 If rule = c_Dutr.wmd_rule.wmd_add Then
                                     bm(n1, 2) = ""
-                                    ' Adding a placeholder clears composition. The check before
-                                    ' the operator is then false, so composition ends up holding
-                                    ' only this source's caption.
-                                    composition = ""
                                 Else
                                     bm(n1, 2) = ""
-                                    composition = ""
                                 End If
                             Next
                             sup_beam.Add(bm, key, keyPair)
@@ -80,17 +75,19 @@ Partial Public Class c_sup
                             ' and or rules compare plain values instead of ratios.
                             For bm1 = LBound(wmda) To UBound(wmda) Step 2
                                 If bm1 < 4 Then PairExists = True Else PairExists = False
-                                If addOwnName Then 'если указано поименное трансформирование
-                                    If keepConstitutionHistory Then
-                                        ' The text is the prefix, then the unscaled source value
-                                        ' to two decimals, then the source's own formula in
-                                        ' brackets. The PSI·GAMMA factor is read from the prefix,
-                                        ' not from the number.
-                                        wmda(bm1, 2) = psiStr & "<div id=""valdiv"">{" & Format(wmda(bm1, 0), "0.00") & "}</div>[" & wmda(bm1, 2) & "]"
-                                    Else
-                                        wmda(bm1, 2) = psiStr & "<div id=""valdiv"">{" & Format(wmda(bm1, 0), "0.00") & "}</div>"
+                                For n2 = 0 To 1
+                                    If addOwnName Then 'если указано поименное трансформирование
+                                        If keepConstitutionHistory Then
+                                            ' The text is the prefix, then the unscaled source value
+                                            ' to two decimals, then the source's own formula in
+                                            ' brackets. The stored value is scaled by PSI·GAMMA.
+                                            wmda(bm1 + n2, 2) = psiStr & "<div id=""valdiv"">{" & Format(wmda(bm1 + n2, 0), "0.00") & "}</div>[" & wmda(bm1 + n2, 2) & "]"
+                                        Else
+                                            wmda(bm1 + n2, 2) = psiStr & "<div id=""valdiv"">{" & Format(wmda(bm1 + n2, 0), "0.00") & "}</div>"
+                                        End If
                                     End If
-                                End If
+                                    wmda(bm1 + n2, 0) = wmda(bm1 + n2, 0) * PSI * GAMMA
+                                Next
                             Next
                             sup_beam.Add(wmda, key, keyPair)
                         Else
@@ -269,10 +266,8 @@ Partial Public Class c_sup
                                 nm(n1, 3) = 0.0
                                 If rule = c_Dutr.wmd_rule.wmd_add Then
                                     nm(n1, 2) = ""
-                                    composition = ""
                                 Else
                                     nm(n1, 2) = ""
-                                    composition = ""
                                 End If
                             Next
                             sup_nodes.Add(nm, key)
@@ -307,6 +302,8 @@ Partial Public Class c_sup
                                         wmda(1 + 2 * (index + 1), 2) = psiStr & "<div id=""valdiv"">{" & Format(wmda(1 + 2 * (index + 1), 0), "0.00") & "}</div>"
                                     End If
                                 End If
+                                wmda(0 + 2 * (index + 1), 0) = wmda(0 + 2 * (index + 1), 0) * PSI * GAMMA
+                                wmda(1 + 2 * (index + 1), 0) = wmda(1 + 2 * (index + 1), 0) * PSI * GAMMA
                             Next
                             sup_nodes.Add(wmda, key)
                         Else

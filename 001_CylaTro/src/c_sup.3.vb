@@ -36,8 +36,8 @@ Partial Public Class c_sup
                 Exit Function
         End Select
         On Error Resume Next
-        ' The units digit is the span field, e.g. 123 gives N<sub>3,k</sub>.
-        If isSpanwise Then cap = cap & "<sub>" & lcnum - Int(lcnum / 10) * 10 & ",k</sub>"
+        ' The units digit picks the span name, e.g. 123 gives N<sub>3,k</sub> and 120 N<sub>KL,k</sub>.
+        If isSpanwise Then cap = cap & "<sub>" & groupCap(lcnum - Int(lcnum / 10) * 10) & ",k</sub>"
         ' Appends only the characteristic mark when not spanwise or after an error.
         If Err.Number <> 0 Or Not isSpanwise Then cap = cap & "<sub>k</sub>"
         getDutrLcCaption = cap

@@ -131,28 +131,28 @@ Partial Public Class c_sup
                         res(0, 0) = (lcRes(1) * PSI) * GAMMA * .GAMMA
 
                         res(0, 1) = .kmod
-                        res(0, 2) = loadName
+                        res(0, 2) = loadName & "<div id=""valdiv"">{" & Format(lcRes(1), "0.00") & "}</div>"
                         res(1, 0) = (lcRes(1) * PSI) * GAMMA * .GAMMA
 
                         res(1, 1) = .kmod
-                        res(1, 2) = loadName
+                        res(1, 2) = loadName & "<div id=""valdiv"">{" & Format(lcRes(1), "0.00") & "}</div>"
 
                         res(2, 0) = (lcRes(2) * PSI) * GAMMA * .GAMMA
 
                         res(2, 1) = .kmod
-                        res(2, 2) = loadName
+                        res(2, 2) = loadName & "<div id=""valdiv"">{" & Format(lcRes(2), "0.00") & "}</div>"
                         res(3, 0) = (lcRes(2) * PSI) * GAMMA * .GAMMA
 
                         res(3, 1) = .kmod
-                        res(3, 2) = loadName
+                        res(3, 2) = loadName & "<div id=""valdiv"">{" & Format(lcRes(2), "0.00") & "}</div>"
                         res(4, 0) = (lcRes(4) * PSI) * GAMMA * .GAMMA
 
                         res(4, 1) = .kmod
-                        res(4, 2) = loadName
+                        res(4, 2) = loadName & "<div id=""valdiv"">{" & Format(lcRes(4), "0.00") & "}</div>"
                         res(5, 0) = (lcRes(4) * PSI) * GAMMA * .GAMMA
 
                         res(5, 1) = .kmod
-                        res(5, 2) = loadName
+                        res(5, 2) = loadName & "<div id=""valdiv"">{" & Format(lcRes(4), "0.00") & "}</div>"
 
                         sup_beam.Add(res, kk, ll)
 

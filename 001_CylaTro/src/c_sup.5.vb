@@ -45,8 +45,10 @@ Partial Public Class c_sup
                 Else
                     thisscale = ls(idxL(idVL_1))
                 End If
-                ' The divisor is forced to 1.0 when it is zero, so the comparisons never divide by
-                ' zero.
+                ' Each key's values are compared divided by its scale. The divisor is forced to 1.0
+                ' when it is zero, so the comparisons never divide by zero.
+                scale_1 = thisscale
+                scale_2 = thisscale
                 If scale_1 = 0.0 Then scale_1 = 1.0
                 If scale_2 = 0.0 Then scale_2 = 1.0
                 For Each idVL_2 In sup_beam.keys2ForKey(idVL_1)
@@ -167,6 +169,7 @@ Partial Public Class c_sup
                     thisscale = ls(idxL(idVL_3))
                 End If
 
+                scale_3 = thisscale
                 If scale_3 = 0.0 Then scale_3 = 1.0
 
                 For Each idVL_4 In sup_beam.keys2ForKey(idVL_3)
@@ -279,6 +282,8 @@ containue_modified:
                     thisscale = ls(idxL(idVL_1))
                 End If
 
+                scale_1 = thisscale
+                scale_2 = thisscale
                 If scale_1 = 0.0 Then scale_1 = 1.0
                 If scale_2 = 0.0 Then scale_2 = 1.0
 

@@ -46,14 +46,14 @@ Partial Public Class c_sup
                     ' idxL maps the beam key to a load index, and lNameIdx maps that index to a
                     ' span name.
                     res(i, 0) = spannames(lNameIdx(idxL(key))) 'Load Name
-                    ' If the load lookup fails, column 1 keeps the 0.0 set above.
+                    ' If the load lookup fails, columns 1 and 3 keep the 0.0 set above.
                     On Error Resume Next  'not loads defined
                     res(i, 1) = ls(idxL(key)) 'Load
-                    On Error GoTo 0
                     res(i, 2) = key2 'Theta
                     ' H is the sum of all earlier keys' loads plus this load times theta, e.g.
                     ' earlier loads 10 and 5, load 4, theta 0.5 gives 15 + 2 = 17.
                     res(i, 3) = runningTotal + (CDbl(ls(idxL(key))) * CDbl(key2)) 'H
+                    On Error GoTo 0
                     res(i, 4) = it(0, 0) 'p
                     res(i, 5) = it(1, 0) 'M
                     res(i, 6) = it(2, 0) 'V
@@ -62,7 +62,9 @@ Partial Public Class c_sup
                 Next key2
                 ' Added only after every theta row of this key, so all rows of one key share the
                 ' same base.
+                On Error Resume Next
                 runningTotal += ls(idxL(key))
+                On Error GoTo 0
             Next key
             getResultArray = res
         ElseIf resType And wm_supResType.wm_SLS Then
@@ -89,7 +91,9 @@ Partial Public Class c_sup
                     res(i, 1) = it(5, 0) 'v
                     i = i + 1
                 Next key2
+                On Error Resume Next
                 runningTotal += ls(idxL(key))
+                On Error GoTo 0
             Next key
             getResultArray = res
         End If
@@ -107,7 +111,7 @@ JUMP:
         Get
             htmlFilename = name & ".html"
             If includePath Then
-                htmlFilename = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase) & "\" + htmlFilename
+                htmlFilename = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location) & "\" + htmlFilename
             End If
         End Get
     End Property

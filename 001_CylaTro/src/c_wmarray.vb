@@ -181,12 +181,13 @@ Public Class c_wmarray
         Get
 
             If unique = True Then
-                Dim temp_array() As Object
+                Dim temp_array(-1) As Object
                 Dim i As Integer
 
                 ' Each key's first occurrence is kept, in stored order. Every key is compared with
-                ' all keys kept so far, so the cost grows with the square of count.
-                For i = LBound(p_keys) To nKeys
+                ' all keys kept so far, so the cost grows with the square of count. An empty list
+                ' gives an empty array.
+                For i = 0 To nKeys
 
                     Dim unique_bool = False
                     If Not isArrayEmpty(temp_array) Then
@@ -304,7 +305,7 @@ Public Class c_wmarray
                 End If
             End If
 
-            ' Errors from comparing key2 values are suppressed, so a failed comparison leaves b2
+            ' Errors from comparing key2 values are suppressed, so a failed lookup leaves b2
             ' unset and is treated as no match.
             On Error Resume Next
             Dim b2
@@ -395,10 +396,14 @@ Public Class c_wmarray
         Dim i As Integer
         key2Exists = False
         For i = 0 To nKeys
-            If p_keys2(i) = myKey Then
-                key2Exists = True
-                Exit For
-            End If
+            ' A key2 that cannot be compared with myKey, such as False beside a text, is no match.
+            Try
+                If p_keys2(i) = myKey Then
+                    key2Exists = True
+                    Exit For
+                End If
+            Catch ex As InvalidCastException
+            End Try
         Next i
     End Function
 

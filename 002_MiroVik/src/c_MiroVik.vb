@@ -408,8 +408,9 @@ Public Class c_MiroVik
                     If Err.Number <> 0 Then
                         '--- nicht alle löschbar
                         flush = -2
+                    ElseIf flush >= 0 Then
+                        flush = flush + 1
                     End If
-                    flush = flush + 1
                 End If
             Next s
             On Error GoTo 0
@@ -564,7 +565,7 @@ Public Class c_MiroVik
             '--- text00
             If draw00 Then
                 If text00 = "" Then
-                    text00 = "(" & Format(x1, numberformat00) & "/" & Format(y1, NUMBERFORMAT_1) & ")"
+                    text00 = "(" & Format(x1, numberformat00) & "/" & Format(y1, numberformat00) & ")"
                 End If
                 ' The label's bottom-right corner sits on the origin, so the text lands up and
                 ' left of the cross.
@@ -1257,8 +1258,8 @@ Public Class c_MiroVik
 
             If drawDimensions Then
                 Me.font.color = RGB(0, 0, 0)
-                Call drawDimensionLine(0, h, b, h, , Me.mmToUser_Y(5), e_miroVikDimLineType.horizontal)
-                Call drawDimensionLine(0, 0, 0, h, , Me.mmToUser_X(5), e_miroVikDimLineType.vertical)
+                Call drawDimensionLine(0, h, b, h, , 5, e_miroVikDimLineType.horizontal)
+                Call drawDimensionLine(0, 0, 0, h, , 5, e_miroVikDimLineType.vertical)
             End If
         Else
             Me.font.color = RGB(150, 150, 150)
@@ -1272,11 +1273,11 @@ Public Class c_MiroVik
                                        -h * Math.Sin(alpha * PI / 180) + b * Math.Cos(alpha * PI / 180), _
                                        h * Math.Cos(alpha * PI / 180) + b * Math.Sin(alpha * PI / 180), _
                                        Format(b, "0"), _
-                                       Me.mmToUser_Y(5), e_miroVikDimLineType.aligned)
+                                       5, e_miroVikDimLineType.aligned)
                 Call drawDimensionLine(0, 0, -h * Math.Sin(alpha * PI / 180), _
                                        h * Math.Cos(alpha * PI / 180), _
                                        Format(h, "0"), _
-                                       Me.mmToUser_X(5), e_miroVikDimLineType.aligned)
+                                       5, e_miroVikDimLineType.aligned)
             End If
 
             '--- winkel abtragen
