@@ -277,17 +277,17 @@ Public Class SupTests
                                                                         q.addq(1, 10)
                                                                         q.addq(2, 1.5)
                                                                     End Sub)
-        Dim lengths() As Double = {4, 8}, idx() As Integer = {0, 0, 1}, names() As String = {"1", "2"}
+        Dim lengths() As Double = {4, 8}, idx() As Integer = {0, 0, 1}, nameIdx() As Integer = {0, 1}, names() As String = {"1", "2"}
         Dim strength As Object = CreateObject("cylaTro.c_sup")
         dutr.lcSup(10, strength, wmd_add)
-        Dim uls = strength.getMaxResultArray(-1, -1, wm_ULS, lengths, idx, New Integer() {0, 1}, names)
+        Dim uls = strength.getMaxResultArray(-1, -1, wm_ULS, lengths, idx, nameIdx, names)
         Assert.Equal(New Object() {14.333333333, "1", 0.0, 0.6, 4.0}, row(uls, 0))
         Assert.Equal(New Object() {10.133333333, "1", 0.4, 0.6, 4.0}, row(uls, 2))
-        Dim fire = strength.getMaxResultArray(-1, -1, wm_FIRE, lengths, idx, New Integer() {0, 1}, names)
+        Dim fire = strength.getMaxResultArray(-1, -1, wm_FIRE, lengths, idx, nameIdx, names)
         Assert.Equal("1", fire(2, 1))
         Dim service As Object = CreateObject("cylaTro.c_sup")
         dutr.lcSup(20, service, wmd_add)
-        Dim sls = service.getMaxResultArray(-1, -1, wm_SLS, lengths, idx, New Integer() {0, 1}, names)
+        Dim sls = service.getMaxResultArray(-1, -1, wm_SLS, lengths, idx, nameIdx, names)
         Assert.Equal(New Object() {18.666666667, "1", 0.5, 4.0}, row(sls, 0, 3))
     End Sub
 
