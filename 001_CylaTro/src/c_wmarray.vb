@@ -72,13 +72,13 @@ Public Class c_wmarray
     ''' This field is untyped and uninitialized, so it starts as Nothing, which the Boolean property
     ''' reads as False.
     ''' </summary>
-    Private p_allowMultipleKeysPairs
+    Private p_allowMultipleKeyPairs
     Public Property allowMultipleKeyPairs() As Boolean
         Get
-            allowMultipleKeyPairs = p_allowMultipleKeysPairs
+            allowMultipleKeyPairs = p_allowMultipleKeyPairs
         End Get
         Set(ByVal value As Boolean)
-            p_allowMultipleKeysPairs = value
+            p_allowMultipleKeyPairs = value
         End Set
     End Property
 
@@ -140,7 +140,7 @@ Public Class c_wmarray
         If isArrayEmpty(myArray) Then Exit Sub 'myarray is empty or not assigned
 
         Dim ix, iy, endIndex, iStep As Long
-        Dim tempValue, tempValueKey
+        Dim tempValue
 
         endIndex = UBound(myArray)  'Get the end index of the array
 
@@ -159,11 +159,9 @@ Public Class c_wmarray
                 While iy >= 0 And myArray(iy) > myArray(iy + iStep)
 
                     tempValue = myArray(iy)
-                    tempValueKey = myArray(iy)
 
                     myArray(iy) = myArray(iy + iStep)
                     myArray(iy + iStep) = tempValue
-                    myArray(iy + iStep) = tempValueKey
 
                     'Ternary operation to see if the Y position will remain within the array
                     If iy > iStep Then iy = iy - iStep Else iy = 0
@@ -298,9 +296,7 @@ Public Class c_wmarray
                     myKeyDesc = myKey
                     On Error GoTo 0
                     If myKeyDesc <> "" Then myKeyDesc = " (key:" & myKeyDesc & ")"
-                    ' -2147211502 is WMA_ErrKeyExists (&H80042712) written as a signed 32-bit
-                    ' value, which is the HRESULT COM clients see.
-                    Err.Raise(-2147211502, "Add", WMA_ErrDescKeyExists & myKeyDesc)
+                    Err.Raise(WMA_ErrorConstants.WMA_ErrKeyExists, "Add", WMA_ErrDescKeyExists & myKeyDesc)
                     Exit Function
                 End If
             End If
@@ -320,7 +316,7 @@ Public Class c_wmarray
                         myKeyDesc = myKey
                         On Error GoTo 0
                         If myKeyDesc <> "" Then myKeyDesc = " (key:" & myKeyDesc & ")"
-                        Err.Raise(-2147211502, "Add", WMA_ErrDescKeyExists & myKeyDesc)
+                        Err.Raise(WMA_ErrorConstants.WMA_ErrKeyExists, "Add", WMA_ErrDescKeyExists & myKeyDesc)
                         Exit Function
                     End If
                 End If
@@ -337,9 +333,7 @@ Public Class c_wmarray
                             myKeyDesc = myKey & ", " & myKey2
                             On Error GoTo 0
                             If myKeyDesc <> "" Then myKeyDesc = " (keys:" & myKeyDesc & ")"
-                            ' -2147211501 is WMA_ErrKeyPairExists (&H80042713) as a signed 32-bit
-                            ' value.
-                            Err.Raise(-2147211501, "Add", WMA_ErrDescKeyPairExists & myKeyDesc)
+                            Err.Raise(WMA_ErrorConstants.WMA_ErrKeyPairExists, "Add", WMA_ErrDescKeyPairExists & myKeyDesc)
                             Exit Function
                         End If
                     End If
@@ -531,8 +525,7 @@ Public Class c_wmarray
             Exit Property
 err_handler:
             itemByIndex = False
-            ' -2147211500 is WMA_ErrInvalidIndex (&H80042714) as a signed 32-bit value.
-            Err.Raise(-2147211500,, WMA_ErrDescInvalidIndex)
+            Err.Raise(WMA_ErrorConstants.WMA_ErrInvalidIndex,, WMA_ErrDescInvalidIndex)
          End Get
     End Property
 
