@@ -763,7 +763,7 @@ Public Class c_Dutr
     '###############################################################################################################
     '#########################################    miroVik Library   #################################################
     '###############################################################################################################
-    Function draw(destinationRange As Object, Optional onlyClearDrawingArea As Boolean = False, Optional combsToDrawDasehd As [String] = "N")
+    Function draw(destinationRange As Object, Optional onlyClearDrawingArea As Boolean = False, Optional combsToDrawDasehd As String = "N")
         Dim b As Object, LX As Double, beamIndex As Object, beamPositions() As Double, lc As Object, lckey As Object, field As Object, w As Object
         Dim data() As Object, dataArray() As Object, dataArrayIndex As Object
         Dim bItem As Object, F As Double, a As Double, q As Double
@@ -787,7 +787,7 @@ Public Class c_Dutr
         'paint a frame/border and write beam numbers and lengths
         wmd.destinationRange = destinationRange
         wmd.setBorder(5)
-        wmd.setCanvas(4, 0, 0, LX, 1)
+        wmd.setCanvas(fitWidth, 0, 0, LX, 1)
         If Not onlyClearDrawingArea Then
             RHeight = wmd.RefHeight
             DrY = RHeight * 0.05
@@ -797,16 +797,16 @@ Public Class c_Dutr
             mmTemp = wmd.mmToUser_X(5)
             For Each beamIndex In beams.keys
                 beamLengthTemp = beamLength(beamIndex)
-                wmd.drawDimensionLine(DrX, RHeight + mmTemp, DrX + beamLengthTemp, RHeight + mmTemp, , 3, 2)
+                wmd.drawDimensionLine(DrX, RHeight + mmTemp, DrX + beamLengthTemp, RHeight + mmTemp, , 3, horizontal)
                 ' A support is drawn under the start of every beam except a left cantilever, plus
                 ' one at the end of the last beam unless it is a right cantilever.
-                If Not beamIsLeftCantilever(beamIndex) Then wmd.drawSupport(DrX, RHeight, 5, 1, 0)
+                If Not beamIsLeftCantilever(beamIndex) Then wmd.drawSupport(DrX, RHeight, 5, SupportPinned, 0)
                 DrX = DrX + beamLengthTemp
-                If beams.keyIndex(beamIndex) = beams.count - 1 AndAlso Not beamIsRightCantilever(beamIndex) Then wmd.drawSupport(DrX, RHeight, 5, 0, 0)
+                If beams.keyIndex(beamIndex) = beams.count - 1 AndAlso Not beamIsRightCantilever(beamIndex) Then wmd.drawSupport(DrX, RHeight, 5, supportFixed, 0)
             Next
             'paint loads
             Dim count As Integer: count = 0
-            Dim lc_letter As [String]
+            Dim lc_letter As String
             Dim lc_letterIndexLB As Integer, lc_letterIndexLBLast As Integer: lc_letterIndexLBLast = -1
             mmTemp = wmd.mmToUser_X(4)
             'Set font
@@ -854,13 +854,13 @@ Public Class c_Dutr
                             a = dataArray(2)
                             ' Loads of value 0 are not drawn. A point load is drawn at the beam
                             ' start plus its distance F.
-                            If a <> 0 Then wmd.drawSingleLoad(2 * mmTemp, Format(a, "0.00"), beamPositions(beamIndex) + F, RHeight - mmTemp - lc_letterIndexLB * 2 * mmTemp * 1.25, 0, 1, 0, 1)
+                            If a <> 0 Then wmd.drawSingleLoad(2 * mmTemp, Format(a, "0.00"), beamPositions(beamIndex) + F, RHeight - mmTemp - lc_letterIndexLB * 2 * mmTemp * 1.25, 0, 1, selfWeight, 1)
                         Case wm_ltype_q
                             field = dataArray(0)
                             beamIndex = beams.keyIndex(field)
                             beamLengthTemp = beamLength(field)
                             q = dataArray(1)
-                            If q <> 0 Then wmd.drawUniformLoad(mmTemp, Format(q, "0.00"), beamPositions(beamIndex), RHeight - mmTemp - lc_letterIndexLB * 2 * mmTemp * 1.25, beamPositions(beamIndex) + beamLengthTemp, RHeight - mmTemp - lc_letterIndexLB * 2 * mmTemp * 1.25, 0, 0)
+                            If q <> 0 Then wmd.drawUniformLoad(mmTemp, Format(q, "0.00"), beamPositions(beamIndex), RHeight - mmTemp - lc_letterIndexLB * 2 * mmTemp * 1.25, beamPositions(beamIndex) + beamLengthTemp, RHeight - mmTemp - lc_letterIndexLB * 2 * mmTemp * 1.25, 0, selfWeight)
                     End Select
                 Next
                 lc_letterIndexLBLast = lc_letterIndexLB
