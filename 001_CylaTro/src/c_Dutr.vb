@@ -252,7 +252,7 @@ Public Class c_Dutr
     Public Sub assembleMatricesLC(Optional thisLCKeyOnly As Integer = -1)
         Dim i As Integer, k As Integer, mtx() As Double, b As Object, lc As Object, bItem As Object, n1 As Object, n2 As Object, field As Integer
         Dim data() As Object, L As Double
-        Dim F As Double, q As Double
+        Dim xF As Double, q As Double
         Dim lastX1 As Double, lastX2 As Double
         Dim x1 As Double, x2 As Double, a As Double, lam As Double, mu As Double
         Dim keys, lckey
@@ -284,22 +284,22 @@ Public Class c_Dutr
                         i = data(0)
                         k = beams.keyIndex(i)
                         L = beamLength(i)
-                        F = data(1)
+                        xF = data(1)
                         a = data(2)
                         lam = data(1) / L
                         mu = 1 - lam
                         ' Load terms of the three-moment equation for a point load a at distance
-                        ' F. With a = 10, F = 2 and L = 5: lam = 0.4, mu = 0.6, x1 = -96 and x2 =
+                        ' xF. With a = 10, xF = 2 and L = 5: lam = 0.4, mu = 0.6, x1 = -96 and x2 =
                         ' -84.
                         x1 = -(1 + mu) * lam * mu * a * L * L
                         x2 = -(1 + lam) * lam * mu * a * L * L
                         ' The moment of a cantilever load about its support is collected
-                        ' separately. A left cantilever of length 1.5 with a = 4 at F = 0.5 adds
+                        ' separately. A left cantilever of length 1.5 with a = 4 at xF = 0.5 adds
                         ' -4 * 1.0 = -4.
                         If beamIsLeftCantilever(i) Then
-                            lastX1 = lastX1 - a * (L - F)
+                            lastX1 = lastX1 - a * (L - xF)
                         ElseIf beamIsRightCantilever(i) Then
-                            lastX2 = lastX2 - a * F
+                            lastX2 = lastX2 - a * xF
                         End If
                     Case wm_ltype_q
                         i = data(0)
@@ -766,7 +766,7 @@ Public Class c_Dutr
     Function draw(destinationRange As Object, Optional onlyClearDrawingArea As Boolean = False, Optional combsToDrawDasehd As String = "N")
         Dim b As Object, LX As Double, beamIndex As Object, beamPositions() As Double, lc As Object, lckey As Object, field As Object, w As Object
         Dim data() As Object, dataArray() As Object, dataArrayIndex As Object
-        Dim bItem As Object, F As Double, a As Double, q As Double
+        Dim bItem As Object, xF As Double, a As Double, q As Double
         b = CreateObject("CylaTro.c_Beam")
         lc = CreateObject("CylaTro.c_LoadCase")
         bItem = CreateObject("CylaTro.c_loadItem")
@@ -850,11 +850,11 @@ Public Class c_Dutr
                             field = dataArray(0)
                             beamIndex = beams.keyIndex(field)
                             beamLengthTemp = beamLength(field)
-                            F = dataArray(1)
+                            xF = dataArray(1)
                             a = dataArray(2)
                             ' Loads of value 0 are not drawn. A point load is drawn at the beam
-                            ' start plus its distance F.
-                            If a <> 0 Then wmd.drawSingleLoad(2 * mmTemp, Format(a, "0.00"), beamPositions(beamIndex) + F, RHeight - mmTemp - lc_letterIndexLB * 2 * mmTemp * 1.25, 0, 1, selfWeight, 1)
+                            ' start plus its distance xF.
+                            If a <> 0 Then wmd.drawSingleLoad(2 * mmTemp, Format(a, "0.00"), beamPositions(beamIndex) + xF, RHeight - mmTemp - lc_letterIndexLB * 2 * mmTemp * 1.25, 0, 1, selfWeight, 1)
                         Case wm_ltype_q
                             field = dataArray(0)
                             beamIndex = beams.keyIndex(field)
