@@ -37,11 +37,7 @@ Partial Public Class c_sup
                                 ' composition keeps its text.
                                 bm(n1, 0) = 0.0
                                 bm(n1, 1) = 0.6
-                                If rule = c_Dutr.wmd_rule.wmd_add Then
-                                    bm(n1, 2) = ""
-                                Else
-                                    bm(n1, 2) = ""
-                                End If
+                                bm(n1, 2) = ""
                             Next
                             sup_beam.Add(bm, key, keyPair)
                         End If
@@ -98,7 +94,6 @@ Partial Public Class c_sup
                             itemByKeyPair = sup_beam.itemByKeyPair(key, keyPair)
                             For bm1 = LBound(wmda) To UBound(wmda) Step 2
                                 If bm1 < 4 Then PairExists = True Else PairExists = False
-                                psiStr = ""
                                 psiStr = ""
                                 If PSI <> 1 Then
                                     If psiCaption = Nothing Then
@@ -264,11 +259,7 @@ Partial Public Class c_sup
                                 nm(n1, 0) = 0.0
                                 nm(n1, 1) = 0.6
                                 nm(n1, 3) = 0.0
-                                If rule = c_Dutr.wmd_rule.wmd_add Then
-                                    nm(n1, 2) = ""
-                                Else
-                                    nm(n1, 2) = ""
-                                End If
+                                nm(n1, 2) = ""
                             Next
                             sup_nodes.Add(nm, key)
                         End If
@@ -279,7 +270,6 @@ Partial Public Class c_sup
                     For Each key In .sup_nodes.keys(True, True)
                         If Not sup_nodes.keyExists(key) Then
                             wmda = .sup_nodes.itemByKey(key).Clone() ' a copy: the source keeps its texts
-                            psiStr = ""
                             psiStr = ""
                             If PSI <> 1 Then
                                 If psiCaption = Nothing Then

@@ -1,5 +1,3 @@
-Imports cylaTro.subs
-
 Partial Public Class c_sup
     Private Function getDutrLcCaption(ByVal lcnum As Integer, ByVal isSpanwise As Boolean) As String
         Dim groupCap() As String

@@ -9,9 +9,6 @@ Partial Public Class c_sup
 #Region "BeamResults"
     Function getResultArray(Optional klKey As Integer = -1, Optional krKey As Integer = -1, Optional resType As wm_supResType = wm_supResType.wm_ULS, Optional ls As Object = Nothing, Optional idxL As Object = Nothing, Optional lNameIdx As Object = Nothing, Optional spannames As Object = Nothing) As Object
         Dim res(,) As Object
-        If TypeName(ls) = "Double()" Then
-
-        End If
         ' Flags are tested with And, and ULS is checked first, so a value holding both ULS and SLS
         ' gives ULS rows only.
         If resType And wm_supResType.wm_ULS Then

@@ -73,15 +73,10 @@ Partial Public Class c_sup
                         For i = 0 To 5
                             res(i, 0) = 0.0
                             res(i, 1) = 0.6
-                            If rule = c_Dutr.wmd_rule.wmd_add Then
-                                res(i, 2) = ""
-                                ' Creating a new entry clears composition, so the combination
-                                ' formula built at the end restarts with this case.
-                                composition = ""
-                            Else
-                                res(i, 2) = ""
-                                composition = ""
-                            End If
+                            res(i, 2) = ""
+                            ' Creating a new entry clears composition, so the combination
+                            ' formula built at the end restarts with this case.
+                            composition = ""
                         Next
                         sup_beam.Add(res, kk, ll)
                     End If
@@ -94,11 +89,7 @@ Partial Public Class c_sup
                         For i = 0 To 5
                             res(i, 0) = 0.0
                             res(i, 1) = 0.6
-                            If rule = c_Dutr.wmd_rule.wmd_add Then
-                                res(i, 2) = ""
-                            Else
-                                res(i, 2) = ""
-                            End If
+                            res(i, 2) = ""
                         Next
                         sup_beam.Add(res, kk, ll)
                     End If
@@ -304,13 +295,8 @@ Partial Public Class c_sup
                         maxnodeMatrix(i, 0) = 0.0
                         maxnodeMatrix(i, 1) = 0.6
                         maxnodeMatrix(i, 3) = 0.0
-                        If rule = c_Dutr.wmd_rule.wmd_add Then
-                            maxnodeMatrix(i, 2) = ""
-                            composition = ""
-                        Else
-                            maxnodeMatrix(i, 2) = ""
-                            composition = ""
-                        End If
+                        maxnodeMatrix(i, 2) = ""
+                        composition = ""
                     Next
                     sup_nodes.Add(maxnodeMatrix, nKey)
                 End If
