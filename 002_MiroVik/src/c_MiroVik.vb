@@ -106,35 +106,27 @@ Public Class c_MiroVik
     '--- Einheiten umrechnung (pt=0.3528mm) ---
     Public Function ptToMm(point As Single) As Single
         ' 1 pt is 25.4 / 72 ≈ 0.3528 mm. Example: 72 pt gives 25.4 mm.
-        Dim hp As Single
-        hp = (((point * (1 / 2.83464566929134))))
-        ptToMm = hp
+        ptToMm = point * (1 / 2.83464566929134)
     End Function
     ''' <summary>
     ''' 0.1 × 28.3464566929134 is 72 / 25.4 pt per mm. Example: 10 mm gives 28.35 pt.
     ''' </summary>
     Public Function mmToPt(mm As Single) As Single
-        Dim hp As Single
-        hp = (((mm * (0.1) * 28.3464566929134)))
-        mmToPt = hp
+        mmToPt = mm * 0.1 * 28.3464566929134
     End Function
     Public Function mmToUser_X(size_mm As Single) As Single
         '--- warnung !!!
         '--- richtung  abhängige umrechungsfaktoren !!
-        Dim hR As Single
         ' Paper mm to canvas units along x: mm to pt, then divided by pt per unit. Example: at 0.5
         ' pt per unit, 2 mm is 5.67 pt, so 11.34 units. Needs a nonzero x scale from setCanvas.
-        hR = size_mm / p_canvasScaleX * mmToPt(1)
-        mmToUser_X = hR
+        mmToUser_X = size_mm / p_canvasScaleX * mmToPt(1)
     End Function
     Public Function mmToUser_Y(size_mm As Single) As Single
         '--- warnung !!!
         '--- richtung  abhängige umrechungsfaktoren !!
-        Dim hR As Single
         ' Same as mmToUser_X but with the y scale. The two differ unless setCanvas equalised them
         ' with a fit flag.
-        hR = size_mm / p_canvasScaleY * mmToPt(1)
-        mmToUser_Y = hR
+        mmToUser_Y = size_mm / p_canvasScaleY * mmToPt(1)
     End Function
 
 
@@ -421,18 +413,12 @@ Public Class c_MiroVik
 
 #Region "Transformation"
     Private Function transform(myP As c_point) As c_point
-        Dim r As New c_rectangle
-
-        r = Me.RefRect
         transform = New c_point
         '--- r.w größen beziehen sich auf Pt !!!!
         transform.x = Me.RefRect.x + Me.p_border.borderLeft + (myP.x - Me.canvas.x) * Me.p_canvasScaleX
         transform.y = Me.RefRect.y + Me.p_border.borderTop + (myP.y - Me.canvas.y) * Me.p_canvasScaleY
     End Function
     Private Function backTransform(myP As c_point) As c_point
-        Dim r As New c_rectangle
-
-        r = Me.RefRect
         backTransform = New c_point
         '--- r.w größen beziehen sich auf Pt !!!!
         If Me.p_canvasScaleX <> 0 Then
