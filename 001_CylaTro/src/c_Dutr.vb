@@ -356,7 +356,7 @@ Public Class c_Dutr
         Dim keys, lckey
         Dim field As Integer, n1Index As Integer, key, a As Double, lam As Double
         Dim neighbourKey As Integer, phi As Double
-        Dim ite As Integer, dtx As Double, m1 As Double, mitte As Double
+        Dim ite As Integer, dtx As Double, m1 As Double, m2 As Double
         lc = CreateObject("CylaTro.c_LoadCase")
         b = CreateObject("CylaTro.c_Beam")
         Dim bItem As Object: bItem = CreateObject("CylaTro.c_loadItem")
@@ -421,9 +421,9 @@ Public Class c_Dutr
                 End If
                 w = lc.res_beams.itemByKeyPair(key, 1#)
                 If TypeName(w) = "Nothing" Then
-                    mitte = 0 '0 if Nothing
+                    m2 = 0 '0 if Nothing
                 Else
-                    mitte = w(2) 'Momentenanteil von mtx + 'äußere Momente...
+                    m2 = w(2) 'Momentenanteil von mtx + 'äußere Momente...
                 End If
                 ' Only the support end of a cantilever has an entry yet. The other tenth points
                 ' get a moment falling linearly to zero at the free end: a left cantilever with
@@ -436,7 +436,7 @@ Public Class c_Dutr
                         If TypeName(w) = "Nothing" Then
                             initData(mtx1)
                             If beamIsLeftCantilever(key) Then
-                                mtx1(2) = mitte * x * lc_fac 'from middle point: mitte * x 'from start node: m1*(1-x)   -  the correct Solution stand in between (in the left Cantilever case this is simple x)
+                                mtx1(2) = m2 * x * lc_fac 'from end point: m2 * x 'from start node: m1*(1-x)   -  the correct Solution stand in between (in the left Cantilever case this is simple x)
                             Else
                                 mtx1(2) = m1 * (1 - x) * lc_fac
                             End If
@@ -445,8 +445,8 @@ Public Class c_Dutr
                     Next
                 Else
                     'if not a cantilver, than properly analyze the beam with the known moments to have a more  exact solution:
-                    c1 = (mitte - m1) / L
-                    c2 = (mitte - m1) / L
+                    c1 = (m2 - m1) / L
+                    c2 = (m2 - m1) / L
                     For ite = 0 To 10
                         x = ite / 10
                         ' The end points already hold their support moment, so only shear and end
@@ -455,19 +455,19 @@ Public Class c_Dutr
                             w = lc.res_beams.itemByKeyPair(key, x)
                             If x = 0# Then
                                 w(1) = c1 * lc_fac
-                                w(5) = (-(2 * m1 + mitte) / (6 * b.emod * b.xsI) * L) * lc_fac
+                                w(5) = (-(2 * m1 + m2) / (6 * b.emod * b.xsI) * L) * lc_fac
                             ElseIf x = 1# Then
                                 w(1) = c2 * lc_fac
-                                w(5) = ((m1 + 2 * mitte) / (6 * b.emod * b.xsI) * L) * lc_fac
+                                w(5) = ((m1 + 2 * m2) / (6 * b.emod * b.xsI) * L) * lc_fac
                             End If
                             lc.res_beams.SetByKeyPair(w, key, x)
                         Else
                             initData(mtx1)
                             mtx1(1) = c1
-                            mtx1(2) = ((1 - x) * m1 + x * mitte)
+                            mtx1(2) = ((1 - x) * m1 + x * m2)
                             ' Deflection from the linearly varying moment between the two end
                             ' moments, zero at both supports.
-                            mtx1(4) = ((1 - x - (1 - x) ^ 3) * m1 + (x - x ^ 3) * mitte) / (6 * b.emod * b.xsI / L ^ 2)
+                            mtx1(4) = ((1 - x - (1 - x) ^ 3) * m1 + (x - x ^ 3) * m2) / (6 * b.emod * b.xsI / L ^ 2)
                             lc.res_beams.Add(mtx1, key, x)
                         End If
                     Next
